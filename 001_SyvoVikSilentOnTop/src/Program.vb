@@ -29,6 +29,36 @@ Module Program
     Private Const DEFAULT_WAIT_WINDOW As Integer = 10 ' minutos
 
     ''' <summary>
+    ''' Aguarda o processo e a sua janela principal, e a mantém no topo
+    ''' </summary>
+    Sub Main()
+        CreateDefaultSettings()
+        Dim settings As Settings = ReadSettings()
+
+        WaitForProcess(settings.ProcessName, settings.Interval)
+
+        ' Aguarda a janela principal; com 0 minutos procura uma só vez
+        Dim deadline As DateTime = DateTime.Now.AddMinutes(settings.WindowWaitTime)
+        Do
+            For Each proc As Process In Process.GetProcessesByName(settings.ProcessName)
+                proc.Refresh()
+                Dim hWnd As IntPtr = proc.MainWindowHandle
+                If hWnd <> IntPtr.Zero Then
+                    ShowWindow(hWnd, SW_RESTORE)
+                    Dim success As Boolean = SetWindowPos(hWnd, New IntPtr(HWND_TOPMOST), 0, 0, 0, 0, SWP_NOMOVE Or SWP_NOSIZE)
+                    SetForegroundWindow(hWnd)
+                    WriteToLog(settings.ProcessName, settings.Interval, success)
+                    Return
+                End If
+            Next
+            If DateTime.Now >= deadline Then Exit Do
+            System.Threading.Thread.Sleep(settings.Interval * 1000)
+        Loop
+
+        WriteToLog(settings.ProcessName, settings.Interval, False, $"No main window found within {settings.WindowWaitTime} minute(s)")
+    End Sub
+
+    ''' <summary>
     ''' Obtém o caminho do diretório do executável
     ''' </summary>
     Private Function GetApplicationPath() As String
