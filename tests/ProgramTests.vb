@@ -67,6 +67,6 @@ Public Class SilentOnTopTests
 
         Dim line As String = Assert.Single(File.ReadAllLines(Beside("application.log")))
         Assert.Matches("^\d{4}-\d\d-\d\d \d\d:\d\d:\d\d - ", line)
-        Assert.Contains($" - Process: {name}, Interval: 2s, Status: Failed - No main window found within 0 minute(s)", line.Substring(19))
+        Assert.Equal($" - Process: {name}, Interval: 2s, Status: Failed - No main window found within 0 minute(s)", line.Substring(19))
     End Sub
 End Class

@@ -41,7 +41,6 @@ Module Program
         Dim deadline As DateTime = DateTime.Now.AddMinutes(settings.WindowWaitTime)
         Do
             For Each proc As Process In Process.GetProcessesByName(settings.ProcessName)
-                proc.Refresh()
                 Dim hWnd As IntPtr = proc.MainWindowHandle
                 If hWnd <> IntPtr.Zero Then
                     ShowWindow(hWnd, SW_RESTORE)
