@@ -97,7 +97,7 @@ Module Program
                 Dim lines() As String = File.ReadAllLines(settingsPath)
                 Dim processName As String = "YourAppName"
                 Dim interval As Integer = DEFAULT_INTERVAL
-                Dim WindowWaitTime As Integer = DEFAULT_WAIT_WINDOW
+                Dim windowWaitTime As Integer = DEFAULT_WAIT_WINDOW
                 Dim parsedValue As Integer
 
                 ' Linha 1: Nome do processo
@@ -115,10 +115,10 @@ Module Program
 
                 ' Linha 3: Timeout em minutos
                 If lines.Length > 2 Then
-                    If Integer.TryParse(lines(2).Trim(), parsedValue) Then WindowWaitTime = parsedValue
+                    If Integer.TryParse(lines(2).Trim(), parsedValue) Then windowWaitTime = parsedValue
                 End If
 
-                Return New Settings With {.ProcessName = processName, .Interval = interval, .WindowWaitTime = WindowWaitTime}
+                Return New Settings With {.ProcessName = processName, .Interval = interval, .WindowWaitTime = windowWaitTime}
             End If
         Catch ex As Exception
             ' Usa valores padrão em caso de erro
