@@ -6,12 +6,12 @@ Module Program
     Sub Main(args As String())
         Try
             ' Log the application start time to a text file
-            Dim logFilePath As String = System.IO.Path.Combine(GetApplicationPath(), "timestamp_log.txt")
+            Dim logFilePath As String = Path.Combine(GetApplicationPath(), "timestamp_log.txt")
             ' HH is the 24-hour clock in local time, so 2:05 PM is written 14:05:00.
             Dim currentTime As String = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
             Dim logMessage As String = String.Format("Application started at: {0}", currentTime)
             ' Creates the file if absent, else appends; one line per run.
-            IO.File.AppendAllText(logFilePath, logMessage & Environment.NewLine)
+            File.AppendAllText(logFilePath, logMessage & Environment.NewLine)
 
 
         Catch ex As Exception
@@ -19,7 +19,7 @@ Module Program
     End Sub
 
     Private Function GetApplicationPath() As String
-        Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
+        Return Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
     End Function
 
 End Module
